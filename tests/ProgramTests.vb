@@ -50,8 +50,8 @@ Public Class ProgramTests
     End Sub
 
     ''' <summary>
-    ''' Waits up to 30 s for a line after line number after that starts with start, calling between
-    ''' every 100 ms meanwhile, and gives its number.
+    ''' Waits up to 30 s for the first line past index after that begins with start, and gives its
+    ''' index. Meanwhile between, if given, is called every 100 ms.
     ''' </summary>
     Private Function WaitFor(ByVal start As String, Optional ByVal after As Integer = -1, Optional ByVal between As Action = Nothing) As Integer
         Dim until As Date = Date.Now.AddSeconds(30)
