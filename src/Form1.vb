@@ -44,6 +44,8 @@ Public Class Form1
             Character.Show()
         Catch er As Exception
             MessageBox.Show("Descrizione errore: " & er.Message, "Errore", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Me.Close()
+            Exit Sub
         End Try
 
         ' x is never assigned, so its Width and Height are 0 and the moves go to (0, 640) and then
@@ -70,9 +72,9 @@ Public Class Form1
         Try
             For Each objMgmt In objBatteria.Get()
 
-                ' This reading is saved as the "previous" charge. Timer2 compares its own reading
-                ' against it.
-                PercentualeCaricaPrec = objMgmt("EstimatedChargeRemaining").ToString
+                ' Timer2's last reading is kept as the "previous" charge, or this reading on the first
+                ' tick. Timer2 compares its own reading against it.
+                PercentualeCaricaPrec = If(PercentualeCarica, objMgmt("EstimatedChargeRemaining").ToString)
                 StatoBatteriaNumeri = objMgmt("BatteryStatus").ToString
 
                 ' StatoBatteriaNumeriPrec is Nothing on the first tick and VB compares Nothing as
@@ -98,6 +100,7 @@ Public Class Form1
 
             Next
         Catch er As Exception
+            Timer1.Stop()
             MessageBox.Show(er.ToString, "Errore eccezione non gestita", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 
@@ -106,8 +109,8 @@ Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' Timer1 is only restarted from inside the loop. With no Win32_Battery instance, this timer
-    ''' keeps ticking and Timer1 stays stopped.
+    ''' Timer1 is restarted from inside the loop and after a failed reading. With no Win32_Battery
+    ''' instance, this timer keeps ticking and Timer1 stays stopped.
     ''' </summary>
     Private Sub Timer2_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer2.Tick
 
@@ -139,8 +142,8 @@ Public Class Form1
                     Character.Speak("Lo stato della Batteria è " & StatoBatteriaParole & "!!!!")
                 End If
 
-                ' True only when the charge changed between Timer1's reading and this one. The two
-                ' reads are about 500 ms apart.
+                ' True only when the charge changed since Timer2's last reading, or on the first cycle
+                ' since Timer1's.
                 If PercentualeCarica.ToString <> PercentualeCaricaPrec.ToString Or PercentualeCaricaPrec.ToString <> PercentualeCarica.ToString Then
                     Character.Speak("La percentuale di carica della Batteria rimasta è " & PercentualeCarica & "!!!!")
 
@@ -154,7 +157,9 @@ Public Class Form1
 
             Next
         Catch er As Exception
+            Timer2.Stop()
             MessageBox.Show(er.ToString, "Errore eccezione non gestita", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Timer1.Start()
         End Try
 
 

@@ -106,19 +106,17 @@ Public Class ProgramTests
         StartProgram()
         WaitFor("Lo stato della Batteria è")
 
-        ' Form1 speaks a charge only when it changed between the two reads 500 ms apart, so the
-        ' charge keeps falling until it is spoken.
         Dim charge As Integer = 80
         Dim falling As Action = Sub()
                                     charge -= 1
                                     Write("capacity", charge.ToString)
                                 End Sub
         Dim above30 As Integer = WaitFor(SpokenCharge, , falling)
-        charge = 30
-        Dim below30 As Integer = WaitFor(SpokenCharge, above30, falling)
+        ' Timer2 has just read the charge, so Timer1 reads this one a second before Timer2 does.
+        Write("capacity", "29")
+        Dim below30 As Integer = WaitFor(SpokenCharge & "29!!!!", above30)
 
         Assert.Equal(above30 + 1, below30)
-        Assert.InRange(CInt(Val(lines(below30).Substring(SpokenCharge.Length))), 0, 29)
         Assert.Equal(below30 + 1, WaitFor(Environment.UserName & " la percentuale di carica della Batteria rimasta è inferiore", below30))
     End Sub
 
