@@ -51,16 +51,15 @@ Public Class ProgramTests
 
     ''' <summary>
     ''' Waits up to 30 s for the first line past index after that begins with start, and gives its
-    ''' index. Meanwhile between, if given, is called every 100 ms.
+    ''' index.
     ''' </summary>
-    Private Function WaitFor(ByVal start As String, Optional ByVal after As Integer = -1, Optional ByVal between As Action = Nothing) As Integer
+    Private Function WaitFor(ByVal start As String, Optional ByVal after As Integer = -1) As Integer
         Dim until As Date = Date.Now.AddSeconds(30)
         Do
             SyncLock lines
                 Dim found As Integer = lines.FindIndex(after + 1, Function(l) l.StartsWith(start))
                 If found >= 0 Then Return found
             End SyncLock
-            If between IsNot Nothing Then between()
             Thread.Sleep(100)
         Loop While Date.Now < until
         Throw New TimeoutException("Not printed: " & start & vbLf & String.Join(vbLf, lines))
@@ -106,12 +105,8 @@ Public Class ProgramTests
         StartProgram()
         WaitFor("Lo stato della Batteria è")
 
-        Dim charge As Integer = 80
-        Dim falling As Action = Sub()
-                                    charge -= 1
-                                    Write("capacity", charge.ToString)
-                                End Sub
-        Dim above30 As Integer = WaitFor(SpokenCharge, , falling)
+        Write("capacity", "70")
+        Dim above30 As Integer = WaitFor(SpokenCharge & "70!!!!")
         ' Timer2 has just read the charge, so Timer1 reads this one a second before Timer2 does.
         Write("capacity", "29")
         Dim below30 As Integer = WaitFor(SpokenCharge & "29!!!!", above30)
