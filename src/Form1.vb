@@ -23,7 +23,7 @@ Public Class Form1
     Private PercentualeCarica As String
     Private PercentualeCaricaPrec As String
     Private StatoBatteriaParole As String
-    Private NomeUtente As String = My.User.CurrentPrincipal.Identity.Name.ToString
+    Private NomeUtente As String = My.User.CurrentPrincipal.Identity.Name
 
     Public Sub New()
         MyBase.New()
@@ -144,7 +144,7 @@ Public Class Form1
 
                 ' True only when the charge changed since Timer2's last reading, or on the first cycle
                 ' since Timer1's.
-                If PercentualeCarica.ToString <> PercentualeCaricaPrec.ToString Or PercentualeCaricaPrec.ToString <> PercentualeCarica.ToString Then
+                If PercentualeCarica <> PercentualeCaricaPrec Then
                     Character.Speak("La percentuale di carica della Batteria rimasta è " & PercentualeCarica & "!!!!")
 
                     If Val(PercentualeCarica) < 30 Then
