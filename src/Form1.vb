@@ -48,11 +48,8 @@ Public Class Form1
             Exit Sub
         End Try
 
-        ' x is never assigned, so its Width and Height are 0 and the moves go to (0, 640) and then
-        ' (1100, 640).
-        Dim x As Rectangle
-        Character.MoveTo(x.Width + 0, x.Height + 640)
-        Character.MoveTo(x.Width + 1100, x.Height + 640)
+        Character.MoveTo(0, 640)
+        Character.MoveTo(1100, 640)
         Character.Speak("Ciao " & NomeUtente & " sono Merlino, sono stato creato da Marco-77!!!!")
         Character.Speak("Sono ancora una Beta, non sono ancora sviluppato completamente!!!!")
         Character.Speak("Sono il tuo assistente virtuale, riguardo il reparto energetico del tuo PC Notebook!!!!")
